@@ -34,7 +34,7 @@ Public Class c_StringDate
     Public Shared Function stringDecode(ByVal value As String) As String
         stringDecode = c_StringDate.ascShift(value, -2, 1)
     End Function
-    Private Shared Function ascShift(ByVal value As String, Optional ByVal shift As Integer = 0, Optional ByVal nonConstant As Integer = 0) As String
+    Friend Shared Function ascShift(ByVal value As String, Optional ByVal shift As Integer = 0, Optional ByVal nonConstant As Integer = 0) As String
         'shift each char in value by shift positions, nonConstant*n positions
         Dim acceptedVals As String = String.Empty
         Dim pos As Integer

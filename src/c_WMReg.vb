@@ -1882,6 +1882,7 @@ Public Class c_WMReg
 
         Try
             c_frm = New frm_licence
+            c_frm.appId = appId
             c_frm.licenceResourceName = resName
             c_frm.licenceFileName = licfile
             If IsArray(replacements) Then
@@ -2683,6 +2684,14 @@ Public Class c_WMReg
     Private Enum demoDateType As Integer
         RegistrationDate = 0
         LastAccessedDate = 1
+    End Enum
+
+    ' Failures of isReturncodeValid, which returns 1 for a valid code.
+    Private Enum WM_ACTIVATE_RESULT As Integer
+        WRONG_LENGTH = 2
+        FINGERPRINT_NOT_NUMERIC = 3
+        RETURNCODE_NOT_NUMERIC = 4
+        WRONG_CODE = 5
     End Enum
 
 End Class

@@ -6,7 +6,7 @@ Public Class frm_Registration
 
         Dim temp As String = String.Empty
         ' wmr must be set before the form loads. Every step here reads from it.
-        lblApplication.Text = wmr(0)
+        lblApplication.Text = wmr.applicationID(0)
 
         tbxLicence.Text = wmr.requestCode(False)
         lblStatus01.Text = wmr.registrationStatus
@@ -132,7 +132,7 @@ Public Class frm_Registration
 
         Try
             Call sw.Start()
-            regOK = regOK Or CallByName(wmr, wmr.getCheckPropertyName(CStr(testVar)), CallType.Get)
+            regOK = regOK Or CallByName(wmr, wmr.registrationPropertyName(CStr(testVar)), CallType.Get)
         Catch ex As Exception
             regOK = False
         End Try

@@ -10,7 +10,7 @@ Public Class frm_licence
     ''' the OK button are derived from it.
     ''' </summary>
     Private Const WAITTIME_MS As Long = 3000
-    Private Const DEFAULT_LICENCE_RESSOURCE = "LIC_WM.txt"
+    Private Const DEFAULT_LICENCE_RESSOURCE = "LIC_WM"
     Private Const WMSEC_SETTINGS_FILENAME As String = "WMSecSettings.txt"
     Private WithEvents bw As New System.ComponentModel.BackgroundWorker
 
