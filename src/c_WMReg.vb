@@ -313,6 +313,7 @@ Public Class c_WMReg
 
             End Try
 
+            p_isNetworkRegistration = netRegAllowed
             Return netRegAllowed
         End Get
     End Property

@@ -32,6 +32,7 @@ Public Class LicenceDialogTests
             Assert.True(wmr.UI_ShowLicence())
             Assert.True(d.Done)
             Assert.Contains("Abbrechen", d.Texts(0))
+            Assert.Contains(vbLf & "Statik" & vbLf, d.Texts(0))
         End Using
         Assert.StartsWith("Haftungsausschluss", text)
         Assert.Contains("RES_LIC_WM.txt,True", File.ReadAllText(SettingsFile))
