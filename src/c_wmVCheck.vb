@@ -8,13 +8,14 @@ Imports System.IO
 Public Class c_wmVCheck
     Private Const INTERNET_REGFILE As String = "wwwReg.inf"
     Private Const CONFIRMATION_PREFIX As String = "OK:"
+    Private ReadOnly wmr As New c_WMReg
 
     Public Function checkInternetRegistrationFile(folder As String) As Boolean
         Return File.Exists(Path.Combine(folder, INTERNET_REGFILE))
     End Function
 
     Public Function checkInternetRegistrationWebAccess() As Boolean
-        Return serviceAnswer(New c_WMReg().basepath(), "") <> ""
+        Return serviceAnswer(wmr.basepath(), "") <> ""
     End Function
 
     Public Function checkInternetRegistration(fingerprint As String, folder As String) As Boolean
@@ -31,7 +32,7 @@ Public Class c_wmVCheck
                 address = Trim(sr.ReadLine())
             End Using
             If address = "" Then Return ""
-            Return New c_WMReg().requestURL(address & query)
+            Return wmr.requestURL(address & query)
         Catch ex As Exception
             Return ""
         End Try
