@@ -65,7 +65,7 @@ Public Class c_wmINI
             If p_iniFileName = "" Then
                 Return ""
             Else
-                Return p_iniFilePath & Path.DirectorySeparatorChar & p_iniFileName
+                Return Path.Combine(If(p_iniFilePath, ""), p_iniFileName)
             End If
         End Get
     End Property
@@ -98,8 +98,8 @@ Public Class c_wmINI
                 Return ""
             ElseIf p_userinifilePath = "" Then
                 ' Reached when the name was set while the main path was empty, so the current main
-                ' path is used.
-                Return p_iniFilePath & Path.DirectorySeparatorChar & p_userIniFileName
+                ' path is used, or the current directory when that is empty too.
+                Return Path.Combine(If(p_iniFilePath, ""), p_userIniFileName)
             Else
                 Return p_userinifilePath & Path.DirectorySeparatorChar & p_userIniFileName
             End If
@@ -141,6 +141,8 @@ Public Class c_wmINI
         Dim e As String = String.Empty       ' use for extracted section-title in []
         Dim f As String         ' use for extracted before equal-marks
         Dim r As String = String.Empty       ' will return this to the caller AFTER reading the entire file.
+        ' A file that does not exist yet holds no entries.
+        If Not File.Exists(filename) Then Return r
 
         '####################################################################################################################
         '## Read lines from the file until EndOfFile (given by sr.EndOfStream)
@@ -207,6 +209,7 @@ Public Class c_wmINI
         Dim sGetINIStringResult As String
         Dim singleValue As Single = 0
         Dim integerValue As Integer = 0
+        Dim longValue As Long = 0
         Dim localizedStringValue As String
 
         sGetINIStringResult = GetINIString(filename, section, item)
@@ -266,7 +269,15 @@ Public Class c_wmINI
             End If
             '#Specific if not integerResult else
             If singleResult Then
-                lValue = singleValue
+                ' Whole numbers beyond Integer come back as Long, and numbers that Single would
+                ' round as Double.
+                If Long.TryParse(localizedStringValue, longValue) Then
+                    lValue = longValue
+                ElseIf CDbl(singleValue) <> Double.Parse(localizedStringValue) Then
+                    lValue = Double.Parse(localizedStringValue)
+                Else
+                    lValue = singleValue
+                End If
                 Return lValue
             End If
 
@@ -416,7 +427,7 @@ Public Class c_wmINI
                 returnedData = CStr(value)
                 returnedData = deLocalize(returnedData)
             Case "Date"
-                returnedData = CStr(CDbl(value))
+                returnedData = CStr(CDate(value).ToOADate())
                 returnedData = deLocalize(returnedData)
             Case "String"
                 returnedData = CStr(value)
@@ -491,15 +502,17 @@ Public Class c_wmINI
                     <MarshalAs(UnmanagedType.Struct)> Optional ByVal value As Object = "" _
                     ) As Long
         writeINI = 0
+        Dim fileValue As Object = value
         Try
-            ' Only strings are escaped; other types are converted by WriteINIValue.
+            ' Only strings are escaped; other types are converted by WriteINIValue. The buffer
+            ' keeps the value as given.
             If TypeName(value) = "String" Then
-                value = escapeINIString(CStr(value))
+                fileValue = escapeINIString(CStr(value))
             End If
             ' Writes go to the user file when one is set, otherwise to the main file. The main
             ' file is never changed while a user file is set.
-            writeINI = WriteINIValue(CStr(IIf(userIniFileName = "", iniFileName, userIniFileName)), section, item, value)
-            Trace.WriteLine("WriteINIValue(" & IIf(userIniFileName = "", iniFileName, userIniFileName) & ", " & section & ", " & item & ", " & value & ")")
+            writeINI = WriteINIValue(CStr(IIf(userIniFileName = "", iniFileName, userIniFileName)), section, item, fileValue)
+            Trace.WriteLine("WriteINIValue(" & IIf(userIniFileName = "", iniFileName, userIniFileName) & ", " & section & ", " & item & ", " & fileValue & ")")
 
             '### UPDATE IN BUFFER
             Trace.WriteLine(writeINI & vbTab & Err.Number)
@@ -525,13 +538,8 @@ Public Class c_wmINI
         On Error Resume Next
         resetUserINI = WriteINIValue(CStr(IIf(userIniFileName = "", iniFileName, userIniFileName)), section, item, "")
         '### UPDATE IN BUFFER
-        If p_buffer.Contains("[" & section & "]" & item) Then
-            ' Until the buffer is flushed, getINI returns this cached "" as it is, instead of its
-            ' default or the main-file value.
-            p_buffer.Item("[" & section & "]" & item) = ""
-        Else
-            p_buffer.Add("[" & section & "]" & item, "")
-        End If
+        ' The cached value is dropped, so getINI reads the main-file value or its default again.
+        p_buffer.Remove("[" & section & "]" & item)
 
         If Err.Number <> 0 Then
             resetUserINI = 0
@@ -710,8 +718,8 @@ Public Class c_wmINI
 
 
             If forceString Then
-                ' A missing or unreadable main file throws here, so the user file is not read and
-                ' the catch below returns defaultValue.
+                ' A missing main file reads as empty, so the user file below still counts. An
+                ' unreadable one throws, and the catch below returns defaultValue.
                 result = GetINIString(iniFileName, section, item)
                 result = CStr(result)
             Else
@@ -883,7 +891,7 @@ Public Class c_wmINI
         '## Collect the INI files to read
         '############################################################################################################	
         readAllinis.Add(iniFileName)
-        If Not (userIniFileName = "") Then
+        If Not (userIniFileName = "") AndAlso File.Exists(userIniFileName) Then
             readAllinis.Add(userIniFileName)
         End If
 
@@ -926,7 +934,7 @@ Public Class c_wmINI
 
             If ResultListe.Count = 0 Then
                 ' Callers get three shapes: a String array, "" when nothing matched, or Nothing
-                ' when any file, including the user file, failed to open.
+                ' when a file failed to open. A user file that does not exist yet is skipped.
                 getINISections = ""
             Else
                 getINISections = ResultListe.ToArray

@@ -117,10 +117,10 @@ Public Class frm_licence
                         TextBox1.SelectionStart = 0
                         TextBox1.SelectionLength = 0
                     End Using
-                    ' If the file does not exist, the text stays empty and p_sourceName keeps its
-                    ' previous value.
-                    p_sourceName = "FILE_" & licenceFileName
                 End If
+                ' If the file does not exist, the text stays empty, and acceptance is still kept
+                ' under the file's name.
+                p_sourceName = "FILE_" & licenceFileName
             Else
                 'default resource
                 TextBox1.Text = My.Resources.ResourceManager.GetObject(DEFAULT_LICENCE_RESSOURCE)

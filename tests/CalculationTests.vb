@@ -50,5 +50,7 @@ Public Class CalculationTests
         Assert.Single(found)
         Assert.True(File.Exists(Path.Combine(RegFolder, "fileList.txt")))
         Assert.Equal("0815", wmr.removeAlpha("a0b8-1x5"))
+        Assert.True(wmr.testWritePermission())
+        Assert.False(File.Exists(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "TestPermission.txt")))
     End Sub
 End Class

@@ -10,8 +10,8 @@ Public Class IniTests
 
     Public Sub New()
         Directory.CreateDirectory(folder)
-        File.WriteAllText(mainFile, String.Join(vbCrLf, "# Kommentar", "[Werte]", "ja=<YES>", "nein=<NO>", "zahl=42", "komma=2.5",
-                                                 "text=Holz", "leer=", "[Wand]", "a=main", "b=main", "[Dach]", "c=1", ""))
+        File.WriteAllText(mainFile, String.Join(vbCrLf, "# Kommentar", "[Werte]", "ja=<YES>", "nein=<NO>", "zahl=42", "komma=2.5", "gross=5000000001",
+                                                 "genau=0.1", "text=Holz", "leer=", "[Wand]", "a=main", "b=main", "[Dach]", "c=1", ""))
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
@@ -25,6 +25,8 @@ Public Class IniTests
         Assert.Equal(False, ini.getINI("werte", "NEIN"))
         Assert.Equal(42, ini.getINI("Werte", "zahl"))
         Assert.Equal(2.5F, ini.getINI("Werte", "komma"))
+        Assert.Equal(5000000001L, ini.getINI("Werte", "gross"))
+        Assert.Equal(0.1, ini.getINI("Werte", "genau"))
         Assert.Equal("Holz", ini.getINI("Werte", "text"))
         Assert.Equal("42", ini.getINI("Werte", "zahl", "", True))
         Assert.Equal("fehlt", ini.getINI("Werte", "leer", "fehlt"))
@@ -44,22 +46,28 @@ Public Class IniTests
         Assert.Equal("user", ini.getINI("Wand", "a"))
         ini.flushBuffer()
         Assert.Equal("neu", ini.getINI("Wand", "a"))
+
+        Dim absent = Path.Combine(folder, "none.ini")
+        Assert.Equal("main", New c_wmINI(mainFile, absent).getINI("Wand", "a"))
+        Assert.Equal("neu", New c_wmINI(absent, userFile).getINI("Wand", "a"))
     End Sub
 
     <Fact>
     Public Sub WritesEscapeLineBreaksIntoTheUserFileAndResetFallsBackToMain()
         Dim ini As New c_wmINI(mainFile, userFile)
         ini.writeINI("Wand", "a", "eins" & vbCrLf & "zwei")
+        Assert.Equal("eins" & vbCrLf & "zwei", ini.getINI("Wand", "a"))
         ini.writeINI("Neu", "zahl", 3)
+        Dim day = #2026-12-15 12:00#
+        ini.writeINI("Neu", "datum", day)
         Assert.Contains("a=eins@@r@@nzwei", File.ReadAllText(userFile))
         Assert.DoesNotContain("Neu", File.ReadAllText(mainFile))
         Dim reader As New c_wmINI(mainFile, userFile)
         Assert.Equal("eins" & vbCrLf & "zwei", reader.getINI("Wand", "a"))
         Assert.Equal(3, reader.getINI("Neu", "zahl"))
+        Assert.Equal(day, Date.FromOADate(reader.getINI("Neu", "datum")))
 
         ini.resetUserINI("Wand", "a")
-        Assert.Equal("", ini.getINI("Wand", "a"))
-        ini.flushBuffer()
         Assert.Equal("main", ini.getINI("Wand", "a"))
     End Sub
 
@@ -81,6 +89,7 @@ Public Class IniTests
         Assert.Equal("", ini.getINISections("Boden"))
         Assert.Equal({"a", "b", "z"}, ini.getINISectionValues("wand"))
         Assert.Null(New c_wmINI(Path.Combine(folder, "none.ini")).getINISections())
+        Assert.Equal({"Werte", "Wand", "Dach"}, New c_wmINI(mainFile, Path.Combine(folder, "none.ini")).getINISections())
 
         Assert.True(ini.readAllValues())
         File.Delete(mainFile)
@@ -97,6 +106,8 @@ Public Class IniTests
 
     <Fact>
     Public Sub FileNamesFollowTheGivenPaths()
+        Assert.Equal("bare.ini", New c_wmINI("bare.ini").iniFileName)
+        Assert.Equal("user.ini", New c_wmINI("bare.ini", "user.ini").userIniFileName)
         Dim ini As New c_wmINI(mainFile)
         Assert.Equal(mainFile, ini.iniFileName)
         Assert.Equal(folder, ini.iniFilePath)

@@ -85,5 +85,10 @@ Public Class LicenceDialogTests
         End Using
         File.Delete(licenceFile)
         Assert.Equal("Eigene Lizenzbedingungen", text)
+
+        Using d As New Dialogs(AddressOf Accept)
+            Assert.True(NewReg("Statik").UI_ShowLicence(licenceFile))
+        End Using
+        Assert.Contains("FILE_" & licenceFile & ",True", File.ReadAllText(SettingsFile))
     End Sub
 End Class
