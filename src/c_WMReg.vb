@@ -999,7 +999,6 @@ Public Class c_WMReg
         testDir = Directory.GetParent(GetType(c_WMReg).Assembly.Location).FullName
 
         ' Only tests the rights that are there: the program folder's rights stay as installed.
-        Directory.CreateDirectory(testDir)
 
         Try
             Dim writer As StreamWriter = New StreamWriter(testDir & Path.DirectorySeparatorChar & "TestPermission.txt")
