@@ -210,6 +210,7 @@ Public Class c_wmINI
         Dim singleValue As Single = 0
         Dim integerValue As Integer = 0
         Dim longValue As Long = 0
+        Dim doubleValue As Double = 0
         Dim localizedStringValue As String
 
         sGetINIStringResult = GetINIString(filename, section, item)
@@ -273,8 +274,8 @@ Public Class c_wmINI
                 ' round as Double.
                 If Long.TryParse(localizedStringValue, longValue) Then
                     lValue = longValue
-                ElseIf CDbl(singleValue) <> Double.Parse(localizedStringValue) Then
-                    lValue = Double.Parse(localizedStringValue)
+                ElseIf Double.TryParse(localizedStringValue, doubleValue) AndAlso CDbl(singleValue) <> doubleValue Then
+                    lValue = doubleValue
                 Else
                     lValue = singleValue
                 End If
