@@ -404,7 +404,7 @@ Public Class c_wmINI
         '##############################################################################
         '## Das System schreibt die Datei zurück
         File.WriteAllText(filename, ss, System.Text.Encoding.Default)
-        Return WriteINIString
+        Return 1
     End Function
 
     Private Function WriteINIValue(ByVal filename As String, _
