@@ -83,7 +83,7 @@ Public NotInheritable Class Dialogs
 
     Private Sub timer_Tick(sender As Object, e As EventArgs) Handles timer.Tick
         Dim top = Application.OpenForms.Cast(Of Form)().LastOrDefault(Function(f) f.Visible)
-        If top Is Nothing OrElse steps.Count = 0 Then Return
+        If top Is Nothing OrElse steps.Count = 0 OrElse top Is pressing Then Return
         Dim text = TextOf(top)
         If steps.Peek()(top) Then
             steps.Dequeue()
@@ -114,10 +114,25 @@ Public NotInheritable Class Dialogs
         Return Function(f)
                    Dim b = Buttons(f).FirstOrDefault(Function(x) x.Text = buttonText AndAlso x.Visible AndAlso x.Enabled)
                    If b Is Nothing Then Return False
-                   f.BeginInvoke(New Action(AddressOf b.PerformClick))
+                   Press(f, b)
                    Return True
                End Function
     End Function
+
+    Private Shared pressing As Form
+
+    ''' <summary>
+    ''' Posts the click again until the button takes it, as PerformClick drops a click that comes too
+    ''' early; until then the form gets no next step, so that no step is spent on a closing form.
+    ''' </summary>
+    Private Shared Sub Press(f As Form, b As Button)
+        pressing = f
+        f.BeginInvoke(New Action(Sub()
+                                     If f.Visible AndAlso Not b.CanSelect Then Press(f, b) : Return
+                                     pressing = Nothing
+                                     b.PerformClick()
+                                 End Sub))
+    End Sub
 
     Private Shared Function Buttons(c As Control) As IEnumerable(Of Button)
         Return c.Controls.OfType(Of Button)().Concat(c.Controls.Cast(Of Control)().SelectMany(AddressOf Buttons))
